@@ -167,10 +167,10 @@ Partial Class admin_users_bulkclone
         '***
         '*** If there are files in here delete them: Schema.ini (Text driver control file) & the uploaded file
         '***
-        If File.Exists(HttpContext.Current.Server.MapPath("\upload\schema.ini")) Then File.Delete(HttpContext.Current.Server.MapPath("\upload\schema.ini"))
-        Dim uploadedFilePath As String = HttpContext.Current.Server.MapPath("\upload\" & strFileName)
+        If File.Exists(HttpContext.Current.Server.MapPath("/upload/schema.ini")) Then File.Delete(HttpContext.Current.Server.MapPath("/upload/schema.ini"))
+        Dim uploadedFilePath As String = HttpContext.Current.Server.MapPath("/upload/" & strFileName)
         ' The same containment check guards the delete.
-        If IsPathInsideFolder(uploadedFilePath, HttpContext.Current.Server.MapPath("\upload")) AndAlso File.Exists(uploadedFilePath) Then File.Delete(uploadedFilePath)
+        If IsPathInsideFolder(uploadedFilePath, HttpContext.Current.Server.MapPath("/upload")) AndAlso File.Exists(uploadedFilePath) Then File.Delete(uploadedFilePath)
 
         '***
         '*** Redirect
