@@ -35,7 +35,7 @@ Namespace Passwordstate
         End Sub
 
         Public Function ReturnCSSStyling() As String
-            Return "<link rel=""stylesheet"" type=""text/css"" href=""/styles/site.css"" />"
+            Return "<link rel=""stylesheet"" href=""/styles/site.css"" />"
         End Function
 
         Public Function QueryIfSecurityAdminRole(ByVal role As String) As Boolean
