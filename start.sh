@@ -9,7 +9,7 @@ if ! su postgres -c "psql -Atc \"SELECT 1 FROM pg_roles WHERE rolname = 'bulkclo
 fi
 dotnet build src/App.vbproj
 mkdir -p src/upload && ln -sfn upload src/Upload
-pkill -f fastcgi-mono-server4 || true
+pkill -f fastcgi-mono-server4 && while pgrep -f fastcgi-mono-server4 > /dev/null; do sleep 1; done
 nginx -s stop -c "$PWD/nginx.conf" 2>/dev/null || true
 MONO_IOMAP=all nohup fastcgi-mono-server4 /applications=/:"$PWD/src" /socket=tcp:127.0.0.1:9000 > /tmp/bulkclone-mono.log 2>&1 &
 nginx -c "$PWD/nginx.conf"

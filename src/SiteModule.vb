@@ -54,6 +54,10 @@ Namespace Passwordstate
             Query("INSERT INTO importerrors (userid, importtype, message) VALUES (@p0, @p1, @p2)", SessionUserID, importType, message)
         End Sub
 
+        Public Function QueryImportErrors() As DataTable
+            Return Query("SELECT message FROM importerrors WHERE userid = @p0 ORDER BY id", SessionUserID)
+        End Function
+
         ' The destination gets the source's permissions on shared lists that it lacks; the source's
         ' Admin permissions on private lists may pass to the destination, and its permissions on
         ' shared lists may then be removed.

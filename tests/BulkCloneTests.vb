@@ -1,6 +1,5 @@
 ' Runs against the site that start.sh serves, arranging and reading rows in its database.
 Public Class BulkCloneTests
-    Const Site As String = "http://127.0.0.1:8080/admin/users/"
     Const Header As String = "SourceUserID,DestinationUserID,MovePrivateLists,RemovePermissions"
     ReadOnly Upload As String = AppContext.BaseDirectory & "../../../../src/upload/"
     ReadOnly Run As String = Guid.NewGuid().ToString("N").Substring(0, 8)
@@ -20,7 +19,7 @@ Public Class BulkCloneTests
     End Function
 
     Private Function Client(ByVal user As String) As HttpClient
-        Dim http As New HttpClient(New HttpClientHandler With {.AllowAutoRedirect = False})
+        Dim http As New HttpClient(New HttpClientHandler With {.AllowAutoRedirect = False}) With {.BaseAddress = New Uri("http://127.0.0.1:8080/admin/users/")}
         If user IsNot Nothing Then http.DefaultRequestHeaders.Authorization = New Headers.AuthenticationHeaderValue("Basic", Convert.ToBase64String(Text.Encoding.UTF8.GetBytes(Run & user & ":x")))
         Return http
     End Function
@@ -29,11 +28,11 @@ Public Class BulkCloneTests
     Private Function Post(ByVal target As String, Optional ByVal fileName As String = Nothing, Optional ByVal csv As String = "") As HttpResponseMessage
         Dim http As HttpClient = Client("admin")
         Dim form As New MultipartFormDataContent From {{New StringContent(target), "__EVENTTARGET"}}
-        For Each field As Match In Regex.Matches(http.GetStringAsync(Site & "bulkclone.aspx").Result, "name=""(__VIEWSTATE|__EVENTVALIDATION)"" id=""\w+"" value=""([^""]*)""")
+        For Each field As Match In Regex.Matches(http.GetStringAsync("bulkclone.aspx").Result, "name=""(__VIEWSTATE|__EVENTVALIDATION)"" id=""\w+"" value=""([^""]*)""")
             form.Add(New StringContent(field.Groups(2).Value), field.Groups(1).Value)
         Next
         If fileName IsNot Nothing Then form.Add(New StringContent(Header & vbLf & csv.Replace("~", Run)), "RadUpload1", Run & fileName)
-        Return http.PostAsync(Site & "bulkclone.aspx", form).Result
+        Return http.PostAsync("bulkclone.aspx", form).Result
     End Function
 
     Private Function Permissions() As String
@@ -43,18 +42,18 @@ Public Class BulkCloneTests
     <Fact>
     Public Sub SecurityAdminOpensPage()
         Dim http As HttpClient = Client("admin")
-        Dim body As String = http.GetStringAsync(Site & "bulkclone.aspx").Result
+        Dim body As String = http.GetStringAsync("bulkclone.aspx").Result
         For Each part As String In {"href=""/styles/site.css""", "type=""file"" name=""RadUpload1""", "&#39;SubmitButton&#39;", "&#39;CancelButton&#39;", "href=""bulkclone.csv"""}
             Assert.Contains(part, body)
         Next
-        Assert.Equal(Header, http.GetStringAsync(Site & "bulkclone.csv").Result.Trim())
+        Assert.Equal(Header, http.GetStringAsync("bulkclone.csv").Result.Trim())
     End Sub
 
     <Fact>
     Public Sub OthersAreTurnedAway()
-        Assert.Equal("/error/nonsecurityadmin.aspx", Client("plain").GetAsync(Site & "bulkclone.aspx").Result.Headers.Location.ToString())
-        Assert.Equal(HttpStatusCode.Unauthorized, Client(Nothing).GetAsync(Site & "bulkclone.aspx").Result.StatusCode)
-        Assert.Equal(HttpStatusCode.Forbidden, Client("stranger").GetAsync(Site & "bulkclone.aspx").Result.StatusCode)
+        Assert.Equal("/error/nonsecurityadmin.aspx", Client("plain").GetAsync("bulkclone.aspx").Result.Headers.Location.ToString())
+        Assert.Equal(HttpStatusCode.Unauthorized, Client(Nothing).GetAsync("bulkclone.aspx").Result.StatusCode)
+        Assert.Equal(HttpStatusCode.Forbidden, Client("stranger").GetAsync("bulkclone.aspx").Result.StatusCode)
     End Sub
 
     <Fact>
@@ -65,6 +64,10 @@ Public Class BulkCloneTests
         Assert.Equal("/admin/users/clonefailures.aspx?failures=6&successes=1", response.Headers.Location.ToString())
         Assert.Equal("1:SourceUserIDis 2:DestinationUserIDis 3:MovePrivateListsis 4:RemovePermissionsis 5:SourceUserIDof 6:DestinationUserIDof",
             Db("SELECT string_agg(split_part(message, ' ', 2) || split_part(message, ' ', 3) || split_part(message, ' ', 4), ' ' ORDER BY id) FROM importerrors WHERE userid = @p0 || 'admin'"))
+        Dim body As String = Client("admin").GetStringAsync(response.Headers.Location).Result
+        Assert.Contains(">6</span> rows failed and <span id=""labelSuccesses"">1</span>", body)
+        Assert.Equal(WebUtility.HtmlEncode(Db("SELECT string_agg(message, '|' ORDER BY id) FROM importerrors WHERE userid = @p0 || 'admin'")),
+                     String.Join("|", Regex.Matches(body, "<div>(.*?)</div>").Select(Function(m) m.Groups(1).Value)))
         Assert.Equal("SdView SsView", Permissions())
         Assert.False(File.Exists(Upload & Run & ".csv"))
     End Sub
@@ -77,6 +80,7 @@ Public Class BulkCloneTests
            "('P1', 's1', 'Admin'), ('A', 's2', 'View'), ('P2', 's2', 'Admin')) v(n, u, r) ON name = @p0 || n")
         Dim response As HttpResponseMessage = Post("SubmitButton", ".csv", "~s1,~d1,True,False" & vbLf & "~s2,~d2,False,True")
         Assert.Equal("/admin/users/clonesuccess.aspx?successes=2", response.Headers.Location.ToString())
+        Assert.Contains(">2</span> user accounts", Client("admin").GetStringAsync(response.Headers.Location).Result)
         Assert.Equal("Ad1Modify Ad2View As1Modify Bd1View Bs1Admin P1d1Admin P2s2Admin", Permissions())
     End Sub
 

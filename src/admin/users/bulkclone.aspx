@@ -18,12 +18,12 @@
         <asp:Image ID="loadingImage1" runat="server" ImageUrl="~/images/blank.png" />
         <asp:Repeater ID="repeaterResults" runat="server">
             <HeaderTemplate>Uploaded files:</HeaderTemplate>
-            <ItemTemplate><div><%# Eval("FileName") %></div></ItemTemplate>
+            <ItemTemplate><div><%# HttpUtility.HtmlEncode(Eval("FileName")) %></div></ItemTemplate>
         </asp:Repeater>
         <asp:Label ID="labelNoInvalidResults1" runat="server" Text="No files were rejected." />
         <asp:Repeater ID="repeaterInvalidResults1" runat="server" Visible="false">
             <HeaderTemplate>Rejected files (only .csv is allowed):</HeaderTemplate>
-            <ItemTemplate><div><%# Eval("FileName") %></div></ItemTemplate>
+            <ItemTemplate><div><%# HttpUtility.HtmlEncode(Eval("FileName")) %></div></ItemTemplate>
         </asp:Repeater>
     </form>
 </body>
