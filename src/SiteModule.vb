@@ -63,7 +63,7 @@ Namespace Passwordstate
         ' shared lists may then be removed.
         Public Sub CloneUserPermissions(ByVal source As String, ByVal destination As String, ByVal moveAdminPrivateLists As Boolean, ByVal removePermissions As Boolean)
             Dim sql As String = "INSERT INTO permissions (listid, userid, permission) SELECT p.listid, @p1, p.permission FROM permissions p JOIN passwordlists l ON l.listid = p.listid " &
-                "WHERE p.userid = @p0 AND NOT l.private AND NOT EXISTS (SELECT 1 FROM permissions d WHERE d.listid = p.listid AND d.userid = @p1);"
+                "WHERE p.userid = @p0 AND NOT l.private ON CONFLICT DO NOTHING;"
             If moveAdminPrivateLists Then
                 sql &= "UPDATE permissions p SET userid = @p1 FROM passwordlists l WHERE l.listid = p.listid AND l.private AND p.userid = @p0 AND p.permission = 'Admin' " &
                     "AND NOT EXISTS (SELECT 1 FROM permissions d WHERE d.listid = p.listid AND d.userid = @p1);"

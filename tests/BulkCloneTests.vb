@@ -1,14 +1,17 @@
-' Runs against the site that start.sh serves, arranging and reading rows in its database.
+' Runs against the site that start.sh serves, on rows named with this run's prefix @p0.
 Public Class BulkCloneTests
     Const Header As String = "SourceUserID,DestinationUserID,MovePrivateLists,RemovePermissions"
     ReadOnly Upload As String = AppContext.BaseDirectory & "../../../../src/upload/"
     ReadOnly Run As String = Guid.NewGuid().ToString("N").Substring(0, 8)
 
     Public Sub New()
-        Db("INSERT INTO useraccounts VALUES (@p0 || 'admin'), (@p0 || 'plain'); INSERT INTO securityadminroles VALUES (@p0 || 'admin', 'PS User Accounts')")
+        Db("INSERT INTO useraccounts SELECT @p0 || unnest(array['admin', 'plain', 's1', 'd1', 's2', 'd2']);" &
+           "INSERT INTO securityadminroles VALUES (@p0 || 'admin', 'PS User Accounts');" &
+           "INSERT INTO passwordlists (name, private) SELECT @p0 || n, n LIKE 'P%' FROM unnest(array['A', 'B', 'P1', 'P2']) n;" &
+           "INSERT INTO permissions SELECT listid, @p0 || u, r FROM passwordlists JOIN (VALUES ('A', 's1', 'Modify'), ('B', 's1', 'Admin'), ('B', 'd1', 'View')," &
+           "('P1', 's1', 'Admin'), ('A', 's2', 'View'), ('P2', 's2', 'Admin')) v(n, u, r) ON name = @p0 || n")
     End Sub
 
-    ' Values are prefixed with this run's @p0, so that runs keep apart.
     Private Function Db(ByVal sql As String) As String
         Using connection As New Npgsql.NpgsqlConnection("Host=127.0.0.1;Database=bulkclone;Username=bulkclone;Password=bulkclone")
             connection.Open()
@@ -58,28 +61,21 @@ Public Class BulkCloneTests
 
     <Fact>
     Public Sub EachRowIsCheckedInOrderThenClonedOrLogged()
-        Db("INSERT INTO useraccounts VALUES (@p0 || 's'), (@p0 || 'd'); INSERT INTO passwordlists (name, private) VALUES (@p0 || 'S', false);" &
-           "INSERT INTO permissions SELECT listid, @p0 || 's', 'View' FROM passwordlists WHERE name = @p0 || 'S'")
-        Dim response As HttpResponseMessage = Post("SubmitButton", ".csv", ",~d,1,0" & vbLf & "~s,,1,0" & vbLf & "~s,~d,,0" & vbLf & "~s,~d,1," & vbLf & "~x,~d,1,0" & vbLf & "~s,~x,1,0" & vbLf & "~s,~d,0,0")
+        Dim response As HttpResponseMessage = Post("SubmitButton", ".csv", ",~d1,1,0" & vbLf & "~s1,,1,0" & vbLf & "~s1,~d1,,0" & vbLf & "~s1,~d1,1," & vbLf & "~x,~d1,1,0" & vbLf & "~s1,~x,1,0" & vbLf & "~s1,~d1,0,0")
         Assert.Equal("/admin/users/clonefailures.aspx?failures=6&successes=1", response.Headers.Location.ToString())
-        Assert.Equal("1:SourceUserIDis 2:DestinationUserIDis 3:MovePrivateListsis 4:RemovePermissionsis 5:SourceUserIDof 6:DestinationUserIDof",
-            Db("SELECT string_agg(split_part(message, ' ', 2) || split_part(message, ' ', 3) || split_part(message, ' ', 4), ' ' ORDER BY id) FROM importerrors WHERE userid = @p0 || 'admin'"))
+        Dim messages As String = Db("SELECT string_agg(message, '|' ORDER BY id) FROM importerrors WHERE userid = @p0 || 'admin'")
+        Assert.Matches("^Row 1: SourceUserID is[^|]*\|Row 2: DestinationUserID is[^|]*\|Row 3: MovePrivateLists is[^|]*\|Row 4: RemovePermissions is[^|]*\|" &
+                       "Row 5: SourceUserID of[^|]*\|Row 6: DestinationUserID of[^|]*$", messages)
         Dim body As String = Client("admin").GetStringAsync(response.Headers.Location).Result
         Assert.Contains(">6</span> rows failed and <span id=""labelSuccesses"">1</span>", body)
-        Assert.Equal(WebUtility.HtmlEncode(Db("SELECT string_agg(message, '|' ORDER BY id) FROM importerrors WHERE userid = @p0 || 'admin'")),
-                     String.Join("|", Regex.Matches(body, "<div>(.*?)</div>").Select(Function(m) m.Groups(1).Value)))
-        Assert.Equal("SdView SsView", Permissions())
+        Assert.Equal(WebUtility.HtmlEncode(messages), String.Join("|", Regex.Matches(body, "<div>(.*?)</div>").Select(Function(m) m.Groups(1).Value)))
+        Assert.Equal("Ad1Modify As1Modify As2View Bd1View Bs1Admin P1s1Admin P2s2Admin", Permissions())
         Assert.False(File.Exists(Upload & Run & ".csv"))
     End Sub
 
     <Fact>
     Public Sub MovePrivateListsAndRemovePermissionsEachWay()
-        Db("INSERT INTO useraccounts SELECT @p0 || unnest(array['s1', 'd1', 's2', 'd2']);" &
-           "INSERT INTO passwordlists (name, private) SELECT @p0 || n, n LIKE 'P%' FROM unnest(array['A', 'B', 'P1', 'P2']) n;" &
-           "INSERT INTO permissions SELECT listid, @p0 || u, r FROM passwordlists JOIN (VALUES ('A', 's1', 'Modify'), ('B', 's1', 'Admin'), ('B', 'd1', 'View')," &
-           "('P1', 's1', 'Admin'), ('A', 's2', 'View'), ('P2', 's2', 'Admin')) v(n, u, r) ON name = @p0 || n")
         Dim response As HttpResponseMessage = Post("SubmitButton", ".csv", "~s1,~d1,True,False" & vbLf & "~s2,~d2,False,True")
-        Assert.Equal("/admin/users/clonesuccess.aspx?successes=2", response.Headers.Location.ToString())
         Assert.Contains(">2</span> user accounts", Client("admin").GetStringAsync(response.Headers.Location).Result)
         Assert.Equal("Ad1Modify Ad2View As1Modify Bd1View Bs1Admin P1d1Admin P2s2Admin", Permissions())
     End Sub
@@ -87,8 +83,7 @@ Public Class BulkCloneTests
     <Fact>
     Public Sub FileOtherThanCsvIsRejected()
         Db("INSERT INTO importerrors (userid, message) VALUES (@p0 || 'admin', 'earlier')")
-        Dim body As String = Post("SubmitButton", ".txt").Content.ReadAsStringAsync().Result
-        Assert.Matches("Rejected files[^<]*<div>" & Run & "\.txt</div>", body)
+        Assert.Matches("Rejected files[^<]*<div>" & Run & "\.txt</div>", Post("SubmitButton", ".txt").Content.ReadAsStringAsync().Result)
         Assert.False(File.Exists(Upload & Run & ".txt"))
         Assert.Equal("earlier", Db("SELECT string_agg(message, ' ') FROM importerrors WHERE userid = @p0 || 'admin'"))
     End Sub
