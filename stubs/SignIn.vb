@@ -4,20 +4,18 @@ Public Class BasicSignInModule
     Implements IHttpModule
 
     Public Sub Init(ByVal app As HttpApplication) Implements IHttpModule.Init
-        AddHandler app.AuthenticateRequest, AddressOf Authenticate
-    End Sub
-
-    Private Sub Authenticate(ByVal sender As Object, ByVal e As EventArgs)
-        Dim context As HttpContext = CType(sender, HttpApplication).Context
-        Dim header As String = context.Request.Headers("Authorization")
-        If header Is Nothing OrElse Not header.StartsWith("Basic ") Then
-            context.Response.StatusCode = 401
-            context.Response.AddHeader("WWW-Authenticate", "Basic realm=""site""")
-            CType(sender, HttpApplication).CompleteRequest()
-            Return
-        End If
-        Dim credentials As String = Text.Encoding.UTF8.GetString(Convert.FromBase64String(header.Substring(6)))
-        context.User = New Security.Principal.GenericPrincipal(New Security.Principal.GenericIdentity(credentials.Split(":"c)(0), "Basic"), Nothing)
+        AddHandler app.AuthenticateRequest,
+            Sub()
+                Dim header As String = app.Request.Headers("Authorization")
+                If header Is Nothing OrElse Not header.StartsWith("Basic ") Then
+                    app.Response.StatusCode = 401
+                    app.Response.AddHeader("WWW-Authenticate", "Basic realm=""site""")
+                    app.CompleteRequest()
+                Else
+                    Dim name As String = Text.Encoding.UTF8.GetString(Convert.FromBase64String(header.Substring(6))).Split(":"c)(0)
+                    app.Context.User = New Security.Principal.GenericPrincipal(New Security.Principal.GenericIdentity(name), Nothing)
+                End If
+            End Sub
     End Sub
 
     Public Sub Dispose() Implements IHttpModule.Dispose

@@ -76,6 +76,7 @@ Public Class BulkCloneTests
     <Fact>
     Public Sub MovePrivateListsAndRemovePermissionsEachWay()
         Dim response As HttpResponseMessage = Post("SubmitButton", ".csv", "~s1,~d1,True,False" & vbLf & "~s2,~d2,False,True")
+        Assert.Equal("/admin/users/clonesuccess.aspx?successes=2", response.Headers.Location.ToString())
         Assert.Contains(">2</span> user accounts", Client("admin").GetStringAsync(response.Headers.Location).Result)
         Assert.Equal("Ad1Modify Ad2View As1Modify Bd1View Bs1Admin P1d1Admin P2s2Admin", Permissions())
     End Sub
