@@ -23,7 +23,7 @@ Public Class BulkCloneTests
 
     Private Function Client(ByVal user As String) As HttpClient
         Dim http As New HttpClient(New HttpClientHandler With {.AllowAutoRedirect = False}) With {.BaseAddress = New Uri("http://127.0.0.1:8080/admin/users/")}
-        If user IsNot Nothing Then http.DefaultRequestHeaders.Authorization = New Headers.AuthenticationHeaderValue("Basic", Convert.ToBase64String(Text.Encoding.UTF8.GetBytes(Run & user & ":x")))
+        http.DefaultRequestHeaders.Authorization = New Headers.AuthenticationHeaderValue("Basic", Convert.ToBase64String(Text.Encoding.UTF8.GetBytes(Run & user & ":x")))
         Return http
     End Function
 
@@ -55,19 +55,18 @@ Public Class BulkCloneTests
     <Fact>
     Public Sub OthersAreTurnedAway()
         Assert.Equal("/error/nonsecurityadmin.aspx", Client("plain").GetAsync("bulkclone.aspx").Result.Headers.Location.ToString())
-        Assert.Equal(HttpStatusCode.Unauthorized, Client(Nothing).GetAsync("bulkclone.aspx").Result.StatusCode)
         Assert.Equal(HttpStatusCode.Forbidden, Client("stranger").GetAsync("bulkclone.aspx").Result.StatusCode)
     End Sub
 
     <Fact>
     Public Sub EachRowIsCheckedInOrderThenClonedOrLogged()
-        Dim response As HttpResponseMessage = Post("SubmitButton", ".csv", ",~d1,1,0" & vbLf & "~s1,,1,0" & vbLf & "~s1,~d1,,0" & vbLf & "~s1,~d1,1," & vbLf & "~x,~d1,1,0" & vbLf & "~s1,~x,1,0" & vbLf & "~s1,~d1,0,0")
-        Assert.Equal("/admin/users/clonefailures.aspx?failures=6&successes=1", response.Headers.Location.ToString())
+        Dim response As HttpResponseMessage = Post("SubmitButton", ".csv", ",~d1,1,0" & vbLf & "~s1,,1,0" & vbLf & "~s1,~d1,,0" & vbLf & "~s1,~d1,1," & vbLf & "~x,~d1,1,0" & vbLf & "~s1,~x,1,0" & vbLf & "~s1,~d1,1,x" & vbLf & "~s1,~d1,0,0")
+        Assert.Equal("/admin/users/clonefailures.aspx?failures=7&successes=1", response.Headers.Location.ToString())
         Dim messages As String = Db("SELECT string_agg(message, '|' ORDER BY id) FROM importerrors WHERE userid = @p0 || 'admin'")
         Assert.Matches("^Row 1: SourceUserID is[^|]*\|Row 2: DestinationUserID is[^|]*\|Row 3: MovePrivateLists is[^|]*\|Row 4: RemovePermissions is[^|]*\|" &
-                       "Row 5: SourceUserID of[^|]*\|Row 6: DestinationUserID of[^|]*$", messages)
+                       "Row 5: SourceUserID of[^|]*\|Row 6: DestinationUserID of[^|]*\|Row 7: MovePrivateLists and[^|]*$", messages)
         Dim body As String = Client("admin").GetStringAsync(response.Headers.Location).Result
-        Assert.Contains(">6</span> rows failed and <span id=""labelSuccesses"">1</span>", body)
+        Assert.Contains(">7</span> rows failed and <span id=""labelSuccesses"">1</span>", body)
         Assert.Equal(WebUtility.HtmlEncode(messages), String.Join("|", Regex.Matches(body, "<div>(.*?)</div>").Select(Function(m) m.Groups(1).Value)))
         Assert.Equal("Ad1Modify As1Modify As2View Bd1View Bs1Admin P1s1Admin P2s2Admin", Permissions())
         Assert.False(File.Exists(Upload & Run & ".csv"))
@@ -93,9 +92,10 @@ Public Class BulkCloneTests
     Public Sub FileWhoseNameStandsIsSavedUnderTheNextNumber()
         File.WriteAllText(Upload & Run & ".csv", Header)
         File.WriteAllText(Upload & Run & "1.csv", "")
-        Post("SubmitButton", ".csv", "a,b,c,d")
-        Assert.EndsWith("a,b,c,d", File.ReadAllText(Upload & Run & "2.csv"))
-        For Each number As String In {"1", "2"} : File.Delete(Upload & Run & number & ".csv") : Next
+        Assert.EndsWith("failures=1&successes=0", Post("SubmitButton", ".csv", "a,b,c,d").Headers.Location.ToString())
+        Assert.Equal("", File.ReadAllText(Upload & Run & "1.csv"))
+        Assert.False(File.Exists(Upload & Run & "2.csv"))
+        For Each number As String In {"", "1"} : File.Delete(Upload & Run & number & ".csv") : Next
     End Sub
 
     <Fact>

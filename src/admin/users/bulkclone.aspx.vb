@@ -8,6 +8,8 @@ Imports Passwordstate
 Partial Class admin_users_bulkclone
     Inherits System.Web.UI.Page
 
+    Private strSavedFileName As String
+
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         If Not Page.IsPostBack Then
 
@@ -39,6 +41,7 @@ Partial Class admin_users_bulkclone
         End While
 
         newFile.SaveAs(targetPath)
+        strSavedFileName = Path.GetFileName(targetPath)
     End Sub
 
     Protected Sub SubmitButton_Click(ByVal sender As Object, ByVal e As EventArgs) Handles SubmitButton.Click
@@ -63,7 +66,7 @@ Partial Class admin_users_bulkclone
                 ' Only the last file's name survives the loop, so one file is processed.
                 For Each file In RadUpload1.UploadedFiles
                     strFullFilePath = Server.MapPath("~/Upload")
-                    strFileName = file.GetName()
+                    strFileName = If(strSavedFileName, file.GetName())
                 Next
 
                 ValidateUserIDs(strFileName)
@@ -114,12 +117,15 @@ Partial Class admin_users_bulkclone
             For Each column In csvFields
                 csvData.Tables(0).Columns.Add(column, Type.GetType("System.String"))
             Next
+            While csvData.Tables(0).Columns.Count < 4
+                csvData.Tables(0).Columns.Add()
+            End While
 
             'Loop through the fields in the file. 
             'For each field in the file add it to the datatable.
             While Not fo.EndOfData
                 Dim fields = fo.ReadFields()
-                ' A row with more fields than header columns throws. Missing trailing fields
+                ' A row with more fields than columns throws. Missing trailing fields
                 ' become DBNull, which reads as "" below and is reported as blank.
                 csvData.Tables(0).Rows.Add(fields)
             End While
@@ -154,9 +160,10 @@ Partial Class admin_users_bulkclone
                 ElseIf Not QueryUserExistsInUsersAccounts(DestinationUserID) Then
                     AddImportError("UserAccounts", "Row " & (m + 1).ToString() & ": DestinationUserID of '" & DestinationUserID & "' was not found in the database.")
                     errorCount += 1
+                ElseIf Not (IsNumeric(MoveAdminPrivateLists) Or Boolean.TryParse(MoveAdminPrivateLists, Nothing)) Or Not (IsNumeric(RemovePermissions) Or Boolean.TryParse(RemovePermissions, Nothing)) Then
+                    AddImportError("UserAccounts", "Row " & (m + 1).ToString() & ": MovePrivateLists and RemovePermissions must be True, False or a number.")
+                    errorCount += 1
                 Else
-                    ' CBool accepts "True", "False" or a number. Other text throws here, and the
-                    ' rows already cloned stay cloned.
                     CloneUserPermissions(SourceUserID, DestinationUserID, MoveAdminPrivateLists, CBool(RemovePermissions))
                     successCount += 1
                 End If
