@@ -46,7 +46,6 @@ Partial Class admin_users_bulkclone
 
     Protected Sub SubmitButton_Click(ByVal sender As Object, ByVal e As EventArgs) Handles SubmitButton.Click
 
-        Dim strFullFilePath As String = ""
         Dim strFileName As String = ""
         Dim file As UploadedFile
 
@@ -65,7 +64,6 @@ Partial Class admin_users_bulkclone
 
                 ' Only the last file's name survives the loop, so one file is processed.
                 For Each file In RadUpload1.UploadedFiles
-                    strFullFilePath = Server.MapPath("~/Upload")
                     strFileName = If(strSavedFileName, file.GetName())
                 Next
 
@@ -84,10 +82,6 @@ Partial Class admin_users_bulkclone
 
         EmptyImportErrors()
 
-        successCount = 0
-        errorCount = 0
-
-        dirInfo = ""
         dirInfo = HttpContext.Current.Request.PhysicalApplicationPath & "upload\"
 
         Dim SourceUserID As String = ""
