@@ -76,33 +76,33 @@ Partial Class admin_users_bulkclone
 
     Public Sub ValidateUserIDs(ByVal strFileName As String)
 
-        Dim dirInfo As String
+        Dim uploadFolder As String
         Dim errorCount As Integer = 0
         Dim successCount As Integer = 0
 
         EmptyImportErrors()
 
-        dirInfo = HttpContext.Current.Request.PhysicalApplicationPath & "upload\"
+        uploadFolder = HttpContext.Current.Request.PhysicalApplicationPath & "upload\"
 
         Dim SourceUserID As String = ""
         Dim DestinationUserID As String = ""
         Dim MoveAdminPrivateLists As String = ""
         Dim RemovePermissions As String = ""
 
-        Dim csvFilePath As String = dirInfo & "\" & strFileName
+        Dim csvFilePath As String = uploadFolder & "\" & strFileName
         ' The name comes from the upload, so the resolved path is checked before the file is
         ' opened.
-        If Not IsPathInsideFolder(csvFilePath, dirInfo) Then
+        If Not IsPathInsideFolder(csvFilePath, uploadFolder) Then
             Throw New ArgumentException("The file name must refer to a file in the upload folder.", "strFileName")
         End If
 
-        Dim fo As New FileIO.TextFieldParser(csvFilePath)
-        With fo
+        Dim parser As New FileIO.TextFieldParser(csvFilePath)
+        With parser
             .TextFieldType = FileIO.FieldType.Delimited
             .SetDelimiters(","c)
             ' The first line is the header, and its values become the column names. A repeated
             ' header name makes Columns.Add throw.
-            Dim csvFields = fo.ReadFields()
+            Dim csvFields = parser.ReadFields()
 
             Dim csvData As New DataSet("UserAccounts")
             csvData.Tables.Add("UserAccounts")
@@ -117,8 +117,8 @@ Partial Class admin_users_bulkclone
 
             'Loop through the fields in the file. 
             'For each field in the file add it to the datatable.
-            While Not fo.EndOfData
-                Dim fields = fo.ReadFields()
+            While Not parser.EndOfData
+                Dim fields = parser.ReadFields()
                 ' A row with more fields than columns throws. Missing trailing fields
                 ' become DBNull, which reads as "" below and is reported as blank.
                 csvData.Tables(0).Rows.Add(fields)
